@@ -1,4 +1,4 @@
-Module Module1
+Public Module Module1
     Public ENTRADA, SALIDA As String
     Public Const pi As Double = 3.14159265358979
 
