@@ -118,11 +118,7 @@ Public Module Module1
         ' in the division.
         Huso = 1 + ((LongitudLocal - (octeto2 / 1000000)) / 6)
     End Sub
-    ''' <summary>
-    ''' Rx, Ry and Rz are ByRef and are converted to radians in place, so the caller's variables
-    ''' hold radians after the call.
-    ''' </summary>
-    Public Sub CambiaSistema(ByRef LatitudERad As Double, ByRef LongitudERad As Double, ByRef a1 As Double, ByRef b1 As Double, ByRef IncX As Double, ByRef IncY As Double, ByRef IncZ As Double, ByRef Rx As Double, ByRef Ry As Double, ByRef Rz As Double, ByRef e As Double, ByRef a2 As Double, ByRef b2 As Double, ByRef LatitudS As Double, ByRef Longituds As Double)
+    Public Sub CambiaSistema(ByRef LatitudERad As Double, ByRef LongitudERad As Double, ByRef a1 As Double, ByRef b1 As Double, ByRef IncX As Double, ByRef IncY As Double, ByRef IncZ As Double, ByVal Rx As Double, ByVal Ry As Double, ByVal Rz As Double, ByRef e As Double, ByRef a2 As Double, ByRef b2 As Double, ByRef LatitudS As Double, ByRef Longituds As Double)
 
         Dim N, H, SegRad, dh1, dh2, dh3, NI, C, LatS, LogS, x, y, z, X2, Y2, Z2 As Double
         Dim aElip, bElip, LatE, LonE As Double
@@ -171,7 +167,7 @@ Public Module Module1
         ' Fixed count of 10 passes with no convergence test.
         Do
             N = aElip / Math.Sqrt(1 - C * (Math.Sin(LatS) * (Math.Sin(LatS))))
-            LatS = Math.Atan((z + C * N * Math.Sin(LatE)) / (Math.Sqrt(x ^ 2 + y ^ 2)))
+            LatS = Math.Atan((z + C * N * Math.Sin(LatS)) / (Math.Sqrt(x ^ 2 + y ^ 2)))
             i = i + 1
         Loop Until i > 10
         'Coordenadas Geograficos

@@ -44,6 +44,24 @@ Public Class Module1Tests
     End Sub
 
     <Fact>
+    Public Sub CambiaSistemaEd50ToWgs84MatchesCs2csWithOneSetOfVariables()
+        Dim a2 As Double = 6378137, b2 As Double = a2 * (1 - 1 / 298.257223563)
+        Dim incX As Double = -131.032, incY As Double = -100.251, incZ As Double = -163.354
+        Dim rx As Double = 1.2438, ry As Double = 0.0195, rz As Double = 1.1436, e As Double = -0.00000939
+        ' Latitude and longitude in, then cs2cs's latitude and longitude out, in degrees.
+        Dim puntos(,) As Double = {{40.4168, -3.7038, 40.415623287, -3.705104782},
+                                   {43, -8, 42.998870538, -8.00144258},
+                                   {39.47, -0.3763, 39.46881295, -0.377510103}}
+        For i = 0 To 2
+            Dim latitud, longitud As Double
+            CambiaSistema(SexagesimalaRadian(puntos(i, 0)), SexagesimalaRadian(puntos(i, 1)), SemiejeA, SemiejeB,
+                          incX, incY, incZ, rx, ry, rz, e, a2, b2, latitud, longitud)
+            Assert.Equal(puntos(i, 2), latitud, 0.0000001)
+            Assert.Equal(puntos(i, 3), longitud, 0.0000001)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub DecimalGradosSplitsBothSigns()
         Dim grados, minutos As Short, segundos As Double
         DecimalGrados(40.5125, grados, minutos, segundos)
