@@ -171,7 +171,7 @@ Public Module Module1
             i = i + 1
         Loop Until i > 10
         'Coordenadas Geograficos
-        LogS = Math.Atan(y / x)
+        LogS = Math.Atan2(y, x)
         NI = aElip ^ 2 / (Math.Sqrt(aElip ^ 2 * Math.Cos(LatS) * Math.Cos(LatS) + bElip ^ 2 * Math.Sin(LatS) * Math.Sin(LatS)))
         H = (dh1 / (Math.Cos(LatS))) - NI
 
@@ -202,7 +202,7 @@ Public Module Module1
     ''' Example: 40, 30, 45 gives 40.5125.
     ''' </summary>
     Public Sub GradosDecimal(ByRef grados As Short, ByRef minutos As Short, ByRef segundos As Double, ByRef CifraDecimal As Double)
-        CifraDecimal = grados + (minutos + (segundos / 60)) / 60
+        CifraDecimal = grados + If(grados < 0, -1, 1) * (minutos + (segundos / 60)) / 60
     End Sub
 
 End Module

@@ -80,5 +80,7 @@ Public Class Module1Tests
         Dim cifra As Double
         GradosDecimal(40, 30, 45, cifra)
         Assert.Equal(40.5125, cifra, 12)
+        GradosDecimal(-40, 30, 45, cifra)
+        Assert.Equal(-40.5125, cifra, 12)
     End Sub
 End Class
