@@ -110,13 +110,13 @@ Public Module Module1
     ''' gives zone 30.
     ''' </summary>
     Sub CalculoHuso(ByRef LongitudSexa As Double, ByRef Huso As Short)
-        Dim LongitudLocal, octeto1, octeto2 As Double
+        Dim LongitudLocal, LongitudMillonesimas, RestoMillonesimas As Double
         LongitudLocal = 180 + LongitudSexa
-        octeto1 = LongitudLocal * 1000000
-        octeto2 = (octeto1 Mod 6000000)
+        LongitudMillonesimas = LongitudLocal * 1000000
+        RestoMillonesimas = (LongitudMillonesimas Mod 6000000)
         ' Assigning to Short rounds to the nearest whole number, absorbing small floating errors
         ' in the division.
-        Huso = 1 + ((LongitudLocal - (octeto2 / 1000000)) / 6)
+        Huso = 1 + ((LongitudLocal - (RestoMillonesimas / 1000000)) / 6)
     End Sub
     Public Sub CambiaSistema(ByRef LatitudERad As Double, ByRef LongitudERad As Double, ByRef a1 As Double, ByRef b1 As Double, ByRef IncX As Double, ByRef IncY As Double, ByRef IncZ As Double, ByVal Rx As Double, ByVal Ry As Double, ByVal Rz As Double, ByRef e As Double, ByRef a2 As Double, ByRef b2 As Double, ByRef LatitudS As Double, ByRef Longituds As Double)
 
