@@ -29,7 +29,7 @@ Public Module Module1
     ''' </summary>
     Function UtmGeograficas(ByRef Xutm As Double, ByRef Yutm As Double, ByRef Huso As Short, ByRef LATITUD As Double, ByRef Longitud As Double, ByRef C As Double, ByRef D As Double) As Double
         'Easting>0,Northing>0,Huso>1 y Huso<60
-        Dim S2LAT, c2LAT, T1, T2, T3, FI1, BETA, E1, E2, E3, E4, X1FI, N1, R1, D1, D2, D3, D4 As Double, LncmhUTM, AUX, Difere As Double, aux1 As Double, UTMN As Double
+        Dim S2LAT, c2LAT, T1, T2, T3, E1, E2, E4, X1FI, N1, R1, D1, D2, D3, D4 As Double, LncmhUTM, AUX, Difere As Double, aux1 As Double, UTMN As Double
         Dim a, FactorD As Double
         UTMN = Yutm
         ' Removes the 500000 m false easting; the northing is used as given.
@@ -70,11 +70,10 @@ Public Module Module1
 
 
     Function GeograficasUtm(ByRef LATITUD As Double, ByRef Longitud As Double, ByRef Huso As Short, ByRef Xutm As Double, ByRef Yutm As Double, ByRef C As Double, ByRef D As Double)
-        Dim S2LAT, c2LAT, T1, T2, T3, FI1, BETA, E1, E2, E3, E4, X1FI, N1, R1, D1, D2, D3, D4 As Double, LncmhUTM, AUX, Difere As Double
+        Dim S2LAT, c2LAT, T1, T2, T3, BETA, E1, E2, E3, E4, X1FI, N1, R1 As Double
         Dim LatitudG, LongitudG As Double
         Dim FactorD As Double
 
-        Dim Dbetaa As Double
         LatitudG = LATITUD
         ' Longitude relative to the zone's central meridian, using the same formula as
         ' UtmGeograficas.
@@ -120,9 +119,8 @@ Public Module Module1
     End Sub
     Public Sub CambiaSistema(ByRef LatitudERad As Double, ByRef LongitudERad As Double, ByRef a1 As Double, ByRef b1 As Double, ByRef IncX As Double, ByRef IncY As Double, ByRef IncZ As Double, ByVal Rx As Double, ByVal Ry As Double, ByVal Rz As Double, ByRef e As Double, ByRef a2 As Double, ByRef b2 As Double, ByRef LatitudS As Double, ByRef Longituds As Double)
 
-        Dim N, H, SegRad, dh1, dh2, dh3, NI, C, LatS, LogS, x, y, z, X2, Y2, Z2 As Double
+        Dim N, H, SegRad, dh1, NI, C, LatS, LogS, x, y, z, X2, Y2, Z2 As Double
         Dim aElip, bElip, LatE, LonE As Double
-        Dim MINIMO As Double
         Dim i As Short
 
         aElip = a1
